@@ -34,13 +34,17 @@ Public Class GaugeThisBar
         ' BackColor fill are not used in this mode.
         If _roundCorners Then
             e.Graphics.InterpolationMode = InterpolationMode.HighQualityBilinear
-            e.Graphics.DrawImage(My.Resources.progRoundBG, ClientRectangle)
+            Using roundBG As Bitmap = My.Resources.progRoundBG
+                e.Graphics.DrawImage(roundBG, ClientRectangle)
+            End Using
         Else
             ControlPaint.DrawBorder3D(e.Graphics, _
                                                 ClientRectangle, _
                                                 _borderStyleID, _borderSideID)
 
-            e.Graphics.FillRectangle(New SolidBrush(BackColor), barWidth)
+            Using backBrush As New SolidBrush(BackColor)
+                e.Graphics.FillRectangle(backBrush, barWidth)
+            End Using
         End If
 
 
@@ -79,13 +83,14 @@ Public Class GaugeThisBar
                                             CInt(currSize), _
                                             2)
 
-            Dim grad1 As New LinearGradientBrush(transRect, _gcolor1, _gcolor2, LinearGradientMode.Vertical)
-            Dim grad2 As New LinearGradientBrush(transRect2, _gcolor2, _gcolor1, LinearGradientMode.Vertical)
-            Dim colorB As New SolidBrush(_gcolor2)
+            Using grad1 As New LinearGradientBrush(transRect, _gcolor1, _gcolor2, LinearGradientMode.Vertical), _
+                  grad2 As New LinearGradientBrush(transRect2, _gcolor2, _gcolor1, LinearGradientMode.Vertical), _
+                  colorB As New SolidBrush(_gcolor2)
 
-            e.Graphics.FillRectangle(grad1, transRect)
-            e.Graphics.FillRectangle(grad2, transRect2)
-            e.Graphics.FillRectangle(colorB, transRect3)
+                e.Graphics.FillRectangle(grad1, transRect)
+                e.Graphics.FillRectangle(grad2, transRect2)
+                e.Graphics.FillRectangle(colorB, transRect3)
+            End Using
 
 
         Else
@@ -93,15 +98,17 @@ Public Class GaugeThisBar
             barWidth.Width = CInt(currSize)
             ' GradientModeEnum values 0 to 3 are cast straight to LinearGradientMode, so their
             ' order must stay Horizontal, Vertical, ForwardDiagonal, BackwardDiagonal.
-            Dim textureBrush As New LinearGradientBrush(barWidth, _gcolor1, _gcolor2, CType(_gradMode, LinearGradientMode))
-            e.Graphics.FillRectangle(textureBrush, barWidth)
+            Using textureBrush As New LinearGradientBrush(barWidth, _gcolor1, _gcolor2, CType(_gradMode, LinearGradientMode))
+                e.Graphics.FillRectangle(textureBrush, barWidth)
+            End Using
 
         End If
 
         ' Gaps are painted over the fill in BackColor rather than drawing separate blocks. With
         ' SegmentSize 6 and SegmentGap 1 the gaps start at x = 6, 13, 20 and stop once x reaches
-        ' the fill length.
-        If _segmented Then
+        ' the fill length. With SegmentSize and SegmentGap adding up to 0 or less there is no gap to
+        ' paint, and the loop would never reach the fill length.
+        If _segmented AndAlso _segmentSize + _segmentGap > 0 Then
             Dim c As Integer = CInt(_segmentSize)
             Do Until c >= currSize
                 Dim gapRect As New Rectangle(c, _
@@ -109,9 +116,10 @@ Public Class GaugeThisBar
                                              CInt(_segmentGap), _
                                              barWidth.Height + 3)
 
-                Dim bkBrush As New SolidBrush(BackColor)
+                Using bkBrush As New SolidBrush(BackColor)
 
-                e.Graphics.FillRectangle(bkBrush, gapRect)
+                    e.Graphics.FillRectangle(bkBrush, gapRect)
+                End Using
                 c = CInt(c + (_segmentSize + _segmentGap))
             Loop
 
@@ -168,7 +176,9 @@ Public Class GaugeThisBar
                 End If
         End Select
 
-        g.DrawString(curString, _font, New SolidBrush(ForeColor), textPos)
+        Using textBrush As New SolidBrush(ForeColor)
+            g.DrawString(curString, _font, textBrush, textPos)
+        End Using
 
     End Sub
 

@@ -122,6 +122,15 @@ Public Class GaugeThisBarTests
                 End If
             Next
         Next
+
+        ' SegmentSize 0 and SegmentGap 0 leave no gaps, and the paint must still finish.
+        gauge.SegmentSize = 0
+        gauge.SegmentGap = 0
+        Dim painter As New Threading.Thread(Sub() segmented = Paint(gauge))
+        painter.IsBackground = True
+        painter.Start()
+        Assert.True(painter.Join(5000))
+        Assert.True(SamePixels(continuous, segmented))
     End Sub
 
     <Fact>
