@@ -60,9 +60,9 @@ Public Class GaugeThisBar
         If currSize < 1 Then currSize = 1
         If currSize > 6 Then currSize -= 4
 
-        ' Mode 4 is GradientModeEnum.HighLight, which has no LinearGradientMode counterpart; it is
-        ' drawn as two mirrored vertical gradients instead.
-        If _gradMode = 4 Then
+        ' HighLight has no LinearGradientMode counterpart; it is drawn as two mirrored vertical
+        ' gradients instead.
+        If _gradMode = GradientModeEnum.HighLight Then
 
             ' For Height 20, Hlf is 10: the top band covers rows 2 to 9 and the bottom band rows
             ' 10 to 17.
@@ -183,12 +183,12 @@ Public Class GaugeThisBar
     End Sub
 
     ''' <summary>
-    ''' _gradMode 4 is HighLight; _preset 0 is None even though the starting colours match h4xGreen.
+    ''' _preset starts at None even though the starting colours match h4xGreen.
     ''' </summary>
     Private _cVal As Double = 25
     Private _gcolor1 As Color = Color.PaleGreen
     Private _gcolor2 As Color = Color.LimeGreen
-    Private _gradMode As Integer = 4
+    Private _gradMode As Integer = GradientModeEnum.HighLight
     Private _segmented As Boolean = False
     Private _segmentSize As Double = 6
     Private _segmentGap As Double = 1
