@@ -54,7 +54,7 @@ Public Class GaugeThisBar
 
         Dim Hlf As Integer = CInt(Me.Height / 2)
         ' Fill length in pixels, e.g. Width 240, MaxValue 100 and Value 25 give 60.
-        Dim currSize As Double = CDbl(Me.Width / _maxValue * _cVal)
+        Dim currSize As Double = Me.Width / _maxValue * _cVal
 
         ' A nonzero fill is at least 1 pixel; above 6 pixels, 4 are taken off, so 60 becomes 56.
         If currSize < 1 Then currSize = 1
