@@ -22,13 +22,13 @@ Public Class GaugeThisBar
 
         ' Inner area inset 3 pixels on each side: a 240 by 20 control gives (3, 3, 234, 14) after
         ' the shift below.
-        Dim barWidth As New Rectangle(ClientRectangle.X, _
-                                      ClientRectangle.Y, _
-                                      ClientRectangle.Width - 6, _
-                                      ClientRectangle.Height - 6)
+        Dim barRect As New Rectangle(ClientRectangle.X, _
+                                     ClientRectangle.Y, _
+                                     ClientRectangle.Width - 6, _
+                                     ClientRectangle.Height - 6)
 
-        barWidth.X += 3
-        barWidth.Y += 3
+        barRect.X += 3
+        barRect.Y += 3
 
         ' The bitmap is stretched over the whole client area, so BorderStyle, BorderSides and the
         ' BackColor fill are not used in this mode.
@@ -43,7 +43,7 @@ Public Class GaugeThisBar
                                                 _borderStyleID, _borderSideID)
 
             Using backBrush As New SolidBrush(BackColor)
-                e.Graphics.FillRectangle(backBrush, barWidth)
+                e.Graphics.FillRectangle(backBrush, barRect)
             End Using
         End If
 
@@ -52,7 +52,7 @@ Public Class GaugeThisBar
         ' overlay text shows either.
         If _cVal = 0 Then Exit Sub
 
-        Dim Hlf As Integer = CInt(Me.Height / 2)
+        Dim halfHeight As Integer = CInt(Me.Height / 2)
         ' Fill length in pixels, e.g. Width 240, MaxValue 100 and Value 25 give 60.
         Dim currSize As Double = Me.Width / _maxValue * _cVal
 
@@ -64,42 +64,42 @@ Public Class GaugeThisBar
         ' gradients instead.
         If _gradMode = GradientModeEnum.HighLight Then
 
-            ' For Height 20, Hlf is 10: the top band covers rows 2 to 9 and the bottom band rows
-            ' 10 to 17.
-            Dim transRect As New Rectangle(2, _
-                                           2, _
-                                           CInt(currSize), _
-                                           Hlf - 2)
+            ' For Height 20, halfHeight is 10: the top band covers rows 2 to 9 and the bottom band
+            ' rows 10 to 17.
+            Dim topBandRect As New Rectangle(2, _
+                                             2, _
+                                             CInt(currSize), _
+                                             halfHeight - 2)
 
-            Dim transRect2 As New Rectangle(2, _
-                                            Hlf, _
-                                            CInt(currSize), _
-                                            Hlf - 2)
+            Dim bottomBandRect As New Rectangle(2, _
+                                                halfHeight, _
+                                                CInt(currSize), _
+                                                halfHeight - 2)
 
             ' This 2-pixel strip in GradientColor2 covers rows 9 and 10, across the join of the
             ' two bands, so they meet in one solid colour.
-            Dim transRect3 As New Rectangle(2, _
-                                            Hlf - 1, _
-                                            CInt(currSize), _
-                                            2)
+            Dim stripRect As New Rectangle(2, _
+                                           halfHeight - 1, _
+                                           CInt(currSize), _
+                                           2)
 
-            Using grad1 As New LinearGradientBrush(transRect, _gcolor1, _gcolor2, LinearGradientMode.Vertical), _
-                  grad2 As New LinearGradientBrush(transRect2, _gcolor2, _gcolor1, LinearGradientMode.Vertical), _
-                  colorB As New SolidBrush(_gcolor2)
+            Using grad1 As New LinearGradientBrush(topBandRect, _gcolor1, _gcolor2, LinearGradientMode.Vertical), _
+                  grad2 As New LinearGradientBrush(bottomBandRect, _gcolor2, _gcolor1, LinearGradientMode.Vertical), _
+                  stripBrush As New SolidBrush(_gcolor2)
 
-                e.Graphics.FillRectangle(grad1, transRect)
-                e.Graphics.FillRectangle(grad2, transRect2)
-                e.Graphics.FillRectangle(colorB, transRect3)
+                e.Graphics.FillRectangle(grad1, topBandRect)
+                e.Graphics.FillRectangle(grad2, bottomBandRect)
+                e.Graphics.FillRectangle(stripBrush, stripRect)
             End Using
 
 
         Else
 
-            barWidth.Width = CInt(currSize)
+            barRect.Width = CInt(currSize)
             ' GradientModeEnum values 0 to 3 are cast straight to LinearGradientMode, so their
             ' order must stay Horizontal, Vertical, ForwardDiagonal, BackwardDiagonal.
-            Using textureBrush As New LinearGradientBrush(barWidth, _gcolor1, _gcolor2, CType(_gradMode, LinearGradientMode))
-                e.Graphics.FillRectangle(textureBrush, barWidth)
+            Using gradientBrush As New LinearGradientBrush(barRect, _gcolor1, _gcolor2, CType(_gradMode, LinearGradientMode))
+                e.Graphics.FillRectangle(gradientBrush, barRect)
             End Using
 
         End If
@@ -114,7 +114,7 @@ Public Class GaugeThisBar
                 Dim gapRect As New Rectangle(c, _
                                              2, _
                                              CInt(_segmentGap), _
-                                             barWidth.Height + 3)
+                                             barRect.Height + 3)
 
                 Using bkBrush As New SolidBrush(BackColor)
 
