@@ -137,9 +137,9 @@ Public Class GaugeThisBar
         If _overLayID = OverlayStyleEnum.None Then Exit Sub
         Dim textPos As Point
         Dim stringSize As SizeF
-        Dim useAlign As Integer
+        Dim textY As Integer
         ' Fill end as in OnPaint, but without the 1-pixel minimum or the 4-pixel reduction.
-        Dim textCalc As Integer = CInt(Me.Width / _maxValue * _cVal)
+        Dim fillEnd As Integer = CInt(Me.Width / _maxValue * _cVal)
         Dim curString As String = ""
 
         Select Case OverlayStyle
@@ -156,23 +156,23 @@ Public Class GaugeThisBar
         End Select
 
         ' Centres the text vertically in the control.
-        useAlign = CInt((Me.Height - stringSize.Height) / 2)
+        textY = CInt((Me.Height - stringSize.Height) / 2)
 
         Select Case _textAlign
             Case TextAlignEnum.Left
-                textPos = New Point(1, useAlign)
+                textPos = New Point(1, textY)
             Case TextAlignEnum.Center
-                textPos = New Point(CInt((Me.Width / 2) - (stringSize.Width / 2)), useAlign)
+                textPos = New Point(CInt((Me.Width / 2) - (stringSize.Width / 2)), textY)
             Case TextAlignEnum.Right
-                textPos = New Point(CInt(Me.Width - (stringSize.Width)), useAlign)
+                textPos = New Point(CInt(Me.Width - (stringSize.Width)), textY)
             ' Track places the text 5 pixels past the unadjusted fill end (x = 65 for Width 240
             ' and Value 25); when the text would run past the right edge it is pinned
             ' right-aligned instead.
             Case TextAlignEnum.Track
-                If textCalc + stringSize.Width < Me.Width Then
-                    textPos = New Point(CInt(Me.Width / _maxValue * _cVal + 5), useAlign)
+                If fillEnd + stringSize.Width < Me.Width Then
+                    textPos = New Point(CInt(Me.Width / _maxValue * _cVal + 5), textY)
                 Else
-                    textPos = New Point(CInt(Me.Width - stringSize.Width), useAlign)
+                    textPos = New Point(CInt(Me.Width - stringSize.Width), textY)
                 End If
         End Select
 
