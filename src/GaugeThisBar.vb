@@ -110,18 +110,17 @@ Public Class GaugeThisBar
         ' paint, and the loop would never reach the fill length.
         If _segmented AndAlso _segmentSize + _segmentGap > 0 Then
             Dim c As Integer = CInt(_segmentSize)
-            Do Until c >= currSize
-                Dim gapRect As New Rectangle(c, _
-                                             2, _
-                                             CInt(_segmentGap), _
-                                             barRect.Height + 3)
-
-                Using bkBrush As New SolidBrush(BackColor)
+            Using bkBrush As New SolidBrush(BackColor)
+                Do Until c >= currSize
+                    Dim gapRect As New Rectangle(c, _
+                                                 2, _
+                                                 CInt(_segmentGap), _
+                                                 barRect.Height + 3)
 
                     e.Graphics.FillRectangle(bkBrush, gapRect)
-                End Using
-                c = CInt(c + (_segmentSize + _segmentGap))
-            Loop
+                    c = CInt(c + (_segmentSize + _segmentGap))
+                Loop
+            End Using
 
         End If
 
